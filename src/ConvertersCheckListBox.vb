@@ -11,8 +11,8 @@ Public Class ConvertersCheckListBox
     ''' Cached so the dialog's tooltip is updated only when the text changes.
     ''' </summary>
     Protected m_sLastToolTip As String
-    Protected m_hashDescriptions As Hashtable
-    Protected m_hashOriginallyInstalled As Hashtable
+    Protected m_hashDescriptions As New Hashtable
+    Protected m_hashOriginallyInstalled As New Hashtable
     Protected m_ptLastMove As Point
 
     ' --------------------------------------------------------------------------------
