@@ -29,6 +29,8 @@ Public Class CheckListBoxAddIns
                         aNewItem.regInstallProofKey)
                 If regkDetCvtr Is Nothing Then
                     nNewItem = CheckState.Checked
+                Else
+                    regkDetCvtr.Close()
                 End If
                 Dim iNewIndex As Integer = Items.Add(aNewItem.name, nNewItem)
                 If nNewItem = CheckState.Checked Then
@@ -125,12 +127,16 @@ Public Class CheckListBoxAddIns
                                     And Not sUninstallCmdLine Is Nothing Then
                             ' Stores the uninstall command under the item name, only when the item
                             ' has one.
-                            regkDetAddIns = regkDetAddIns.CreateSubKey(sCurItem)
-                            regkDetAddIns.SetValue("cmdLineProgUninstall", sUninstallCmdLine)
-                            regkDetAddIns.SetValue("cmdLineAgrsUninstall", sUninstlArgs)
+                            Dim regkDetItem As Microsoft.Win32.RegistryKey = _
+                                    regkDetAddIns.CreateSubKey(sCurItem)
+                            regkDetItem.SetValue("cmdLineProgUninstall", sUninstallCmdLine)
+                            regkDetItem.SetValue("cmdLineAgrsUninstall", sUninstlArgs)
+                            regkDetItem.Close()
                         ElseIf GetItemCheckState(i) = CheckState.Unchecked And Not bDoInstall Then
-                            regkDetAddIns.DeleteSubKey(sCurItem)
+                            ' An add-in installed outside this tool has no record to delete.
+                            regkDetAddIns.DeleteSubKey(sCurItem, False)
                         End If
+                        regkDetAddIns.Close()
                     End If
                 Catch ex As Configuration.Install.InstallException
                     ' A failed item does not stop the loop.

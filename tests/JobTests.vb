@@ -17,10 +17,11 @@ Public Class JobTests
     Private ReadOnly m_sSrcDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & "/"
     Private ReadOnly m_sLog As String = m_sSrcDir & "log"
 
-    ' One add-in whose commands append a line to the log; its proof key is its own record.
-    Private Function AddIn(ByVal sName As String, ByVal bUninstall As Boolean) As String
+    ' One add-in whose commands append a line to the log; its proof key is its own record unless given.
+    Private Function AddIn(ByVal sName As String, ByVal bUninstall As Boolean, _
+                           Optional ByVal sProofKey As String = Nothing) As String
         Dim sXml As String = "<Add-in><name>" & sName & "</name><description>About " & sName & _
-            "</description><regInstallProofKey>" & RecordKey & sName & "</regInstallProofKey>" & _
+            "</description><regInstallProofKey>" & If(sProofKey, RecordKey & sName) & "</regInstallProofKey>" & _
             "<cmdlineProgInstall>/bin/sh</cmdlineProgInstall><cmdLineAgrsInstall>-c ""echo install " & _
             sName & " '{0}' >> " & m_sLog & """</cmdLineAgrsInstall>"
         If bUninstall Then
@@ -88,13 +89,17 @@ Public Class JobTests
     <Fact>
     Public Sub J3_UninstallsUncheckedInstalledAddInsOnly()
         Registry.LocalMachine.CreateSubKey(RecordKey & "J3-installed").Close()
-        WriteDetails(m_sSrcDir, AddIn("J3-installed", True), AddIn("J3-new", True))
+        ' Installed outside this tool: its proof key exists but it has no record.
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\J3-outside").Close()
+        WriteDetails(m_sSrcDir, AddIn("J3-outside", True, "SOFTWARE\J3-outside"), _
+                     AddIn("J3-installed", True), AddIn("J3-new", True))
         Dim list As AddInsList = LoadList(m_sSrcDir)
-        list.SetItemCheckState(0, CheckState.Unchecked)
-        list.SetItemCheckState(1, CheckState.Unchecked)
+        For i As Integer = 0 To 2
+            list.SetItemCheckState(i, CheckState.Unchecked)
+        Next
         list.InstallSelected(New StatusBar, New ArrayList, False)
 
-        Assert.Equal("uninstall J3-installed" & vbLf, Log())
+        Assert.Equal("uninstall J3-outside" & vbLf & "uninstall J3-installed" & vbLf, Log())
         Assert.Null(Registry.LocalMachine.OpenSubKey(RecordKey & "J3-installed"))
     End Sub
 
