@@ -51,67 +51,67 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub J1_LoadsAddInsWithStatesAndFallsBackToProgramFolder()
-        Registry.LocalMachine.CreateSubKey(RecordKey & "J1-installed").Close()
-        WriteDetails(m_sSrcDir, AddIn("J1-new", False), AddIn("J1-installed", False))
+    Public Sub LoadsAddInsWithStatesAndFallsBackToProgramFolder()
+        Registry.LocalMachine.CreateSubKey(RecordKey & "Load-installed").Close()
+        WriteDetails(m_sSrcDir, AddIn("Load-new", False), AddIn("Load-installed", False))
         Dim list As AddInsList = LoadList(m_sSrcDir)
-        Assert.Equal(New Object() {"J1-new", "J1-installed"}, list.Items.Cast(Of Object).ToArray())
+        Assert.Equal(New Object() {"Load-new", "Load-installed"}, list.Items.Cast(Of Object).ToArray())
         Assert.Equal(CheckState.Checked, list.GetItemCheckState(0))
         Assert.Equal(CheckState.Indeterminate, list.GetItemCheckState(1))
 
         ' A source folder holding no XML reads the Add-Ins folder beside the program.
-        WriteDetails(TestingDir(), AddIn("J1-beside", False))
+        WriteDetails(TestingDir(), AddIn("Load-beside", False))
         Try
             list = LoadList(m_sSrcDir & "empty/")
-            Assert.Equal(New Object() {"J1-beside"}, list.Items.Cast(Of Object).ToArray())
+            Assert.Equal(New Object() {"Load-beside"}, list.Items.Cast(Of Object).ToArray())
         Finally
             Directory.Delete(TestingDir() & "Add-Ins", True)
         End Try
     End Sub
 
     <Fact>
-    Public Sub J2_InstallsCheckedAddInsAndRecordsUninstallCommand()
-        WriteDetails(m_sSrcDir, AddIn("J2-a", True), AddIn("J2-b", False))
+    Public Sub InstallsCheckedAddInsAndRecordsUninstallCommand()
+        WriteDetails(m_sSrcDir, AddIn("Install-a", True), AddIn("Install-b", False))
         Dim list As AddInsList = LoadList(m_sSrcDir)
         Dim statusBar As New StatusBar
         list.InstallSelected(statusBar, New ArrayList, True)
 
-        Assert.Equal("install J2-a " & m_sSrcDir & "Add-Ins\" & vbLf & _
-                     "install J2-b " & m_sSrcDir & "Add-Ins\" & vbLf, Log())
-        Assert.StartsWith("Executing '/bin/sh -c ""echo install J2-b", statusBar.Text)
-        Using record As RegistryKey = Registry.LocalMachine.OpenSubKey(RecordKey & "J2-a")
+        Assert.Equal("install Install-a " & m_sSrcDir & "Add-Ins\" & vbLf & _
+                     "install Install-b " & m_sSrcDir & "Add-Ins\" & vbLf, Log())
+        Assert.StartsWith("Executing '/bin/sh -c ""echo install Install-b", statusBar.Text)
+        Using record As RegistryKey = Registry.LocalMachine.OpenSubKey(RecordKey & "Install-a")
             Assert.Equal("/bin/sh", record.GetValue("cmdLineProgUninstall"))
-            Assert.Equal("-c ""echo uninstall J2-a >> " & m_sLog & """", record.GetValue("cmdLineAgrsUninstall"))
+            Assert.Equal("-c ""echo uninstall Install-a >> " & m_sLog & """", record.GetValue("cmdLineAgrsUninstall"))
         End Using
-        Assert.Null(Registry.LocalMachine.OpenSubKey(RecordKey & "J2-b"))
+        Assert.Null(Registry.LocalMachine.OpenSubKey(RecordKey & "Install-b"))
     End Sub
 
     <Fact>
-    Public Sub J3_UninstallsUncheckedInstalledAddInsOnly()
-        Registry.LocalMachine.CreateSubKey(RecordKey & "J3-installed").Close()
+    Public Sub UninstallsUncheckedInstalledAddInsOnly()
+        Registry.LocalMachine.CreateSubKey(RecordKey & "Uninstall-installed").Close()
         ' Installed outside this tool: its proof key exists but it has no record.
-        Registry.LocalMachine.CreateSubKey("SOFTWARE\J3-outside").Close()
-        WriteDetails(m_sSrcDir, AddIn("J3-outside", True, "SOFTWARE\J3-outside"), _
-                     AddIn("J3-installed", True), AddIn("J3-new", True))
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\Uninstall-outside").Close()
+        WriteDetails(m_sSrcDir, AddIn("Uninstall-outside", True, "SOFTWARE\Uninstall-outside"), _
+                     AddIn("Uninstall-installed", True), AddIn("Uninstall-new", True))
         Dim list As AddInsList = LoadList(m_sSrcDir)
         For i As Integer = 0 To 2
             list.SetItemCheckState(i, CheckState.Unchecked)
         Next
         list.InstallSelected(New StatusBar, New ArrayList, False)
 
-        Assert.Equal("uninstall J3-outside" & vbLf & "uninstall J3-installed" & vbLf, Log())
-        Assert.Null(Registry.LocalMachine.OpenSubKey(RecordKey & "J3-installed"))
+        Assert.Equal("uninstall Uninstall-outside" & vbLf & "uninstall Uninstall-installed" & vbLf, Log())
+        Assert.Null(Registry.LocalMachine.OpenSubKey(RecordKey & "Uninstall-installed"))
     End Sub
 
     <Fact>
-    Public Sub J4_MouseMoveShowsDescriptionAsToolTip()
-        WriteDetails(m_sSrcDir, AddIn("J4-a", False))
+    Public Sub MouseMoveShowsDescriptionAsToolTip()
+        WriteDetails(m_sSrcDir, AddIn("Tip-a", False))
         Dim list As AddInsList = LoadList(m_sSrcDir)
         Dim dlg As InstallOptionsDlg = list.TopLevelControl
 
         list.MoveMouseTo(2)
         Assert.Equal(0, list.LastPointClicked())
-        Assert.Equal("About J4-a", dlg.ToolTip1.GetToolTip(list))
+        Assert.Equal("About Tip-a", dlg.ToolTip1.GetToolTip(list))
 
         list.MoveMouseTo(list.Height - 2)
         Assert.Equal(-1, list.LastPointClicked())
@@ -119,8 +119,8 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_InitializeCheckBoxListReplacesItemsInOrder()
-        WriteDetails(m_sSrcDir, AddIn("J5-old", False))
+    Public Sub InitializeCheckBoxListReplacesItemsInOrder()
+        WriteDetails(m_sSrcDir, AddIn("Fill-old", False))
         Dim list As AddInsList = LoadList(m_sSrcDir)
         list.InitializeComponent(m_sSrcDir, m_sSrcDir, "Converters")
         list.Fill(New ArrayList(New String() {"b", "a"}), CheckState.Unchecked)
