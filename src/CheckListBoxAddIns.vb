@@ -52,7 +52,7 @@ Public Class CheckListBoxAddIns
 
     Public Overloads Sub InitializeComponent(ByVal sSrcDir As String, ByVal sTargetDir As String)
         sTargetDir = sTargetDir & mySubDir
-        MyBase.InitializeComponent(sSrcDir & "Add-Ins\", sTargetDir & "\", mySubDir)
+        MyBase.InitializeComponent(sSrcDir & mySubDir & "\", sTargetDir & "\", mySubDir)
         ' Clear all the hashes
         m_hashInstlCmds.Clear()
         m_hashInstlArgs.Clear()
@@ -63,7 +63,7 @@ Public Class CheckListBoxAddIns
         Dim aFile As String = Dir(m_sSrcDir & myFilter)
 
         If Len(aFile) <= 0 Then
-            m_sSrcDir = TestingDir() & "Add-Ins\"
+            m_sSrcDir = TestingDir() & mySubDir & "\"
             aFile = Dir(m_sSrcDir & myFilter)
         End If
 
